@@ -1,0 +1,1 @@
+INSERT INTO t_Customize VALUES (1, 'Color', 'Background', 'Blue'), (2, 'Size', 'Font', NULL);
