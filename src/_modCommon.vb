@@ -88,6 +88,7 @@ Module _modCommon
             dt = Nothing
         Finally
             If Not sqlReader Is Nothing Then
+                sqlReader.Close()
                 sqlReader = Nothing
             End If
             If Not sqlCmd Is Nothing Then
